@@ -37,9 +37,11 @@ Namespace My
         End Sub
 
         Public Sub WriteInfoEvent(ByVal message As String)
+            EventLog.WriteEntry(sourceName, message, EventLogEntryType.Information)
         End Sub
 
         Public Sub WriteErrorEvent(ByVal errorMessage As String)
+            EventLog.WriteEntry(sourceName, errorMessage, EventLogEntryType.Error)
         End Sub
 
     End Class
