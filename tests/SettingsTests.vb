@@ -10,8 +10,7 @@ Public Class SettingsTests
     Private ReadOnly path As String = EPapInputControlData.ConfigFilePath
 
     Public Sub New()
-        File.Delete(path)
-        EPapInputControlData.Instance.Dispose()
+        Dispose()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
