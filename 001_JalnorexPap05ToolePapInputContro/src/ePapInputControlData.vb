@@ -102,7 +102,7 @@ Public Class EPapInputControlData
 #End Region
 
 #Region "const"
-    Public Shared Readonly ConfigFilePath As String = "C:\JalnorexSoftware\Setting\ePapInputControl.config"
+    Public Shared ReadOnly ConfigFilePath As String = "C:\JalnorexSoftware\Setting\ePapInputControl.config"
 
 #End Region
 
