@@ -58,7 +58,7 @@ Public Class Form1
     End Sub
 
     Public Sub KillProcess(ByVal ArgPrcName As String)
-        Dim _Process As New Diagnostics.Process
+        Dim _Process As Process
         Dim _SearchProcess = New System.Management.ManagementObjectSearcher
         Dim _SearchResult As System.Management.ManagementObjectCollection
         Dim _ObjectItem As System.Management.ManagementObject
